@@ -36,7 +36,7 @@ Public Class adskClass
             If result.Status <> PromptStatus.OK Then
                 Return
             End If
-            ed.WriteMessage("You enter {0} " & result.Value)
+            ed.WriteMessage("You enter {0} ", result.Value)
         Catch ex As System.Exception
             ed.WriteMessage("Error in entering" + ex.Message)
         End Try
@@ -53,7 +53,7 @@ Public Class adskClass
 
             Dim result As PromptIntegerResult = ed.GetInteger(opts)
             If result.Status = PromptStatus.OK Then
-                ed.WriteMessage("You enter {0} " & result.Value)
+                ed.WriteMessage("You enter {0} ", result.Value)
             ElseIf result.Status = PromptStatus.Keyword Then
                 If result.StringResult = "First" Then
                     MsgBox("First option!")
@@ -80,7 +80,7 @@ Public Class adskClass
             If result.Status <> PromptStatus.OK Then
                 Return
             End If
-            ed.WriteMessage("You selected {0} entities " & result.Value.Count)
+            ed.WriteMessage("You selected {0} entities ", result.Value.Count)
         Catch ex As System.Exception
             ed.WriteMessage("Error in Selecting Points" + ex.Message)
         End Try
@@ -100,7 +100,7 @@ Public Class adskClass
             If result.Status <> PromptStatus.OK Then
                 Return
             End If
-            ed.WriteMessage("You selected {0} circles " & result.Value.Count)
+            ed.WriteMessage("You selected {0} circles ", result.Value.Count)
         Catch ex As System.Exception
             ed.WriteMessage("Error in Selecting circle" + ex.Message)
         End Try
