@@ -17,6 +17,8 @@ Public Module Program
 
     <STAThread>
     Public Sub Main(ByVal args() As String)
+        ' Lines as the terminal gives them, so that Esc comes through as a character.
+        Console.SetIn(IO.TextReader.Synchronized(New IO.StreamReader(Console.OpenStandardInput())))
         Dim drawingArea As New Form With {.Text = "Drawing1 - AutoCAD stand-in", .Width = 640, .Height = 480}
         AddHandler drawingArea.MouseUp,
             Sub(sender, e)
