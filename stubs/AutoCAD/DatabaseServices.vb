@@ -9,7 +9,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum OpenMode
         ForRead
         ForWrite
-        ForNotify
     End Enum
 
     Public Structure ObjectId
