@@ -280,14 +280,14 @@ Namespace Autodesk.AutoCAD.EditorInput
             Return True
         End Function
 
-        Private Function CurrentSpace() As IEnumerable(Of Entity)
+        Private Function CurrentSpace() As List(Of Entity)
             Dim space As BlockTableRecord = Document.Database.CurrentSpaceId.Target
             Return space.Entities.Where(Function(e) e.IsLive).ToList()
         End Function
 
         ''' <summary>The entities that `all` or a list of ObjectIds names, or Nothing when one is unknown.</summary>
         Private Function Pick(ByVal input As String) As List(Of Entity)
-            If input.Equals("all", StringComparison.OrdinalIgnoreCase) Then Return CurrentSpace().ToList()
+            If input.Equals("all", StringComparison.OrdinalIgnoreCase) Then Return CurrentSpace()
             Dim picked As New List(Of Entity)
             For Each word As String In input.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                 Dim handle As Long, obj As DBObject = Nothing
