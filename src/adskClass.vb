@@ -453,12 +453,12 @@ Public Class adskClass
 
     <CommandMethod("AddMenuApp")> _
     Public Sub AddMenuApp()
-        ' The menu is only built when it does not yet exist.
+        ' The menu is only built and added when it does not yet exist.
         If m_ContextMenuApp Is Nothing Then
             createMenuApp()
+            ' Add an application-level context menu to the drawing area
+            Application.AddDefaultContextMenuExtension(m_ContextMenuApp)
         End If
-        ' Add an application-level context menu to the drawing area
-        Application.AddDefaultContextMenuExtension(m_ContextMenuApp)
     End Sub
 
     <CommandMethod("RemoveMenuApp")> _
@@ -519,12 +519,16 @@ Public Class adskClass
             Return
         End If
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
+        RemoveHandler db.ObjectAppended, New ObjectEventHandler(AddressOf Me.callback_ObjectAppended)
         AddHandler db.ObjectAppended, New ObjectEventHandler(AddressOf Me.callback_ObjectAppended)
 
+        RemoveHandler db.ObjectErased, New ObjectErasedEventHandler(AddressOf Me.callback_ObjectErased)
         AddHandler db.ObjectErased, New ObjectErasedEventHandler(AddressOf Me.callback_ObjectErased)
 
+        RemoveHandler db.ObjectReappended, New ObjectEventHandler(AddressOf Me.callback_ObjectReappended)
         AddHandler db.ObjectReappended, New ObjectEventHandler(AddressOf Me.callback_ObjectReappended)
 
+        RemoveHandler db.ObjectUnappended, New ObjectEventHandler(AddressOf Me.callback_ObjectUnappended)
         AddHandler db.ObjectUnappended, New ObjectEventHandler(AddressOf Me.callback_ObjectUnappended)
     End Sub
 
@@ -588,9 +592,11 @@ Public Class adskClass
             RXObject.GetClass( _
                 GetType(Circle)), mDrawOverrule, False)
 
-        ' This needs an active document at load time. The regen redraws circles already in the
-        ' drawing through the overrule.
-        Application.DocumentManager.MdiActiveDocument.Editor.Regen()
+        ' With a drawing open at load time, the regen redraws circles already in it through the
+        ' overrule.
+        If Not Application.DocumentManager.MdiActiveDocument Is Nothing Then
+            Application.DocumentManager.MdiActiveDocument.Editor.Regen()
+        End If
     End Sub
 
     Public Sub Terminate() Implements IExtensionApplication.Terminate
