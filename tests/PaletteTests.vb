@@ -32,7 +32,7 @@ Public Class PaletteTests
     <Fact>
     Public Sub TheTreeFollowsAppendEraseUndoRedoAndAddData()
         Const circle As String = "Autodesk.AutoCAD.DatabaseServices.Circle(4)"
-        Typed("mypalette", "addDBEvents", "addDBEvents", "addAnEnt", "c", "0,0", "5")
+        Typed("mypalette", "addDBEvents", "addAnEnt", "c", "0,0", "5")
         Assert.Equal(circle, Nodes())
         Typed("ERASE", "4")
         Assert.Equal("", Nodes())
@@ -48,7 +48,7 @@ Public Class PaletteTests
 
     <Fact>
     Public Sub AddMenuAppAddsTheDrawingAreaMenuAndRemoveMenuAppTakesItAway()
-        Typed("AddMenuApp", "AddMenuApp")
+        Typed("AddMenuApp")
         Dim submenu As ToolStripMenuItem = Program.DefaultContextMenu().Items.Cast(Of ToolStripMenuItem)().Single()
         Assert.Equal("Webcast_AutoCAD", submenu.Text)
         submenu.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Create Employee").PerformClick()

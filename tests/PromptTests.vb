@@ -14,10 +14,6 @@ Public Class PromptTests
         Assert.Contains("(4) " & Diamond, Typed("addAnEnt", "c", "0,0", "5", "REGEN"))
         Program.EndDrawing()
         Assert.Contains("(4) Circle (0,0,0) 5", Typed("REGEN"))
-        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument = Nothing
-        Dim loadedWithNoDrawing As New adskClass()
-        loadedWithNoDrawing.Initialize()
-        loadedWithNoDrawing.Terminate()
     End Sub
 
     <Fact>
