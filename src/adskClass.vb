@@ -160,8 +160,8 @@ Public Class adskClass
                     ' With AllowSpaces off, a space ends the input, so block names cannot contain
                     ' spaces.
                     opt.AllowSpaces = False
-                    Dim resultSting As PromptResult = ed.GetString(opt)
-                    If resultSting.Status = PromptStatus.OK Then
+                    Dim resultString As PromptResult = ed.GetString(opt)
+                    If resultString.Status = PromptStatus.OK Then
                         Dim acCurDb As Database = ed.Document.Database
                         Dim acTrans As Transaction = acCurDb.TransactionManager.StartTransaction()
                         Try
@@ -170,12 +170,12 @@ Public Class adskClass
 
                             ' Check that a block with this name doesn't exist
                             '
-                            If Not (acBlkTbl.Has((resultSting.StringResult))) Then
+                            If Not (acBlkTbl.Has((resultString.StringResult))) Then
 
                                 ' Specify a name for the new block
                                 '
                                 Dim acBlkTblRec As New BlockTableRecord()
-                                acBlkTblRec.Name = resultSting.StringResult
+                                acBlkTblRec.Name = resultString.StringResult
 
                                 ' Open the Block table for write
                                 '
@@ -229,13 +229,13 @@ Public Class adskClass
 
                                 Dim acBlkRef As New BlockReference(resultPoint.Value, _
                                     acBlkTblRec.ObjectId)
-                                Dim acBlkTbl1 As BlockTableRecord
-                                acBlkTbl1 = acTrans.GetObject(acCurDb.CurrentSpaceId, _
+                                Dim acCurSpace As BlockTableRecord
+                                acCurSpace = acTrans.GetObject(acCurDb.CurrentSpaceId, _
                                     OpenMode.ForWrite)
 
                                 ' Add the new block reference to model space
                                 '
-                                acBlkTbl1.AppendEntity(acBlkRef)
+                                acCurSpace.AppendEntity(acBlkRef)
                                 acTrans.AddNewlyCreatedDBObject(acBlkRef, True)
                                 acTrans.Commit()
                             End If
@@ -278,9 +278,9 @@ Public Class adskClass
                 dbObj = myTrans.GetObject(objId, OpenMode.ForWrite)
 
                 If TypeOf dbObj Is Circle Then
-                    Dim cirlce As Circle = dbObj
+                    Dim circ As Circle = dbObj
                     ' Colour index 3 is green in the AutoCAD Color Index.
-                    cirlce.ColorIndex = 3
+                    circ.ColorIndex = 3
                 End If
             Next
             myTrans.Commit()
