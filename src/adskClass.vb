@@ -170,7 +170,7 @@ Public Class adskClass
 
                             ' Check that a block with this name doesn't exist
                             '
-                            If Not (acBlkTbl.Has((resultString.StringResult))) Then
+                            If Not (acBlkTbl.Has(resultString.StringResult)) Then
 
                                 ' Specify a name for the new block
                                 '
@@ -194,15 +194,15 @@ Public Class adskClass
                                 ' Five circles of radius 10, with centres stepping by (20, 10):
                                 ' (0,0), (20,10), (40,20), (60,30), (80,40). These are block
                                 ' coordinates, so the insertion point picked below maps to (0,0).
-                                Dim acCirc1 As New Circle(p, Autodesk.AutoCAD.Geometry.Vector3d.ZAxis, 10.0)
+                                Dim acCirc1 As New Circle(p, Vector3d.ZAxis, 10.0)
                                 p = New Point3d(20, 10, 0.0)
-                                Dim acCirc2 As New Circle(p, Autodesk.AutoCAD.Geometry.Vector3d.ZAxis, 10.0)
+                                Dim acCirc2 As New Circle(p, Vector3d.ZAxis, 10.0)
                                 p = New Point3d(40, 20, 0.0)
-                                Dim acCirc3 As New Circle(p, Autodesk.AutoCAD.Geometry.Vector3d.ZAxis, 10.0)
+                                Dim acCirc3 As New Circle(p, Vector3d.ZAxis, 10.0)
                                 p = New Point3d(60, 30, 0.0)
-                                Dim acCirc4 As New Circle(p, Autodesk.AutoCAD.Geometry.Vector3d.ZAxis, 10.0)
+                                Dim acCirc4 As New Circle(p, Vector3d.ZAxis, 10.0)
                                 p = New Point3d(80, 40, 0.0)
-                                Dim acCirc5 As New Circle(p, Autodesk.AutoCAD.Geometry.Vector3d.ZAxis, 10.0)
+                                Dim acCirc5 As New Circle(p, Vector3d.ZAxis, 10.0)
 
                                 acBlkTblRec.AppendEntity(acCirc1)
                                 acBlkTblRec.AppendEntity(acCirc2)
@@ -438,12 +438,10 @@ Public Class adskClass
         ' Overrule.Overruling is a global switch that turns every registered overrule on or off,
         ' not only the one added here.
         Overrule.Overruling = Not Overrule.Overruling
-        Dim ed As Editor = _
-            Autodesk.AutoCAD.ApplicationServices.Application _
-            .DocumentManager.MdiActiveDocument.Editor
+        Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         ed.WriteMessage( _
-            (ControlChars.CrLf + ("*** Overrule is now " _
-                    + (Overrule.Overruling.ToString + " ***" + ControlChars.CrLf))))
+            ControlChars.CrLf + "*** Overrule is now " _
+                    + Overrule.Overruling.ToString + " ***" + ControlChars.CrLf)
 
         ' Regen redraws existing objects so the switch shows immediately.
         ed.Regen()
